@@ -55,13 +55,15 @@ Public Class Form1
 
         ' From here on, any failing statement is passed over and the next one runs. This covers a
         ' table absent from the old file, a key clash in the target, or MoveFirst on an empty
-        ' recordset. The run still ends with the completion message.
+        ' recordset. A failure in the copy, the stamp or the clean-up is shown at the end in place
+        ' of the completion message.
         On Error Resume Next
         Dim tmpRS As Recordset
         Dim qryst As String
         Dim qrystr As String
-        Dim pname As String
-        Dim ppr As String
+        ' Object, so a NULL source field is moved as NULL instead of leaving the previous row's value.
+        Dim pname As Object
+        Dim ppr As Object
         Dim gp As String
         Dim gpsql As String
         Dim gpr As String
@@ -656,6 +658,9 @@ Public Class Form1
         cmd.Execute()
         dba.Close()
 
+        ' The last failure above, if any; nothing clears Err in between.
+        Dim copyerr As String = Err.Description
+
         ' Everything below reads and writes through DB7 rather than dba.
         LoadDatabase()
 
@@ -791,9 +796,12 @@ Public Class Form1
 
 
         Me.Cursor = Cursors.Default
-        ' Shown whenever the end is reached, including when statements above were passed over on
-        ' failure.
-        MsgBox("Конвертирование завершено", MsgBoxStyle.Information)
+        ' Success is only reported when every copy, the stamp and the clean-up ran.
+        If copyerr <> "" Then
+            MsgBox(copyerr, MsgBoxStyle.Critical)
+        Else
+            MsgBox("Конвертирование завершено", MsgBoxStyle.Information)
+        End If
 
         Exit Sub
         Me.Cursor = Cursors.Default

@@ -55,16 +55,16 @@ Public Class Form1Tests
         Return base
     End Function
 
-    ''' <summary>Runs Convert on the default instance with these paths and presses OK on its closing message.</summary>
-    Private Shared Sub Convert(ByVal oldBase As String, ByVal newBase As String)
+    ''' <summary>Runs Convert on the default instance with these paths, presses OK on its closing message and gives that message's text.</summary>
+    Private Shared Function Convert(ByVal oldBase As String, ByVal newBase As String) As String
         Dim form As konv2.Form1 = konv2.My.Forms.Form1
         form.Show()
         form.TextBox1.Text = oldBase
         form.TextBox2.Text = newBase
         Dim message As List(Of Form) = Answer("OK")
         form.Button3.PerformClick()
-        Assert.Single(message)
-    End Sub
+        Return CStr(message.Single().GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(message.Single()))
+    End Function
 
     <Fact>
     Public Sub StartOpensForm1WithItsPathBoxesAndConvertButton()
@@ -121,11 +121,11 @@ Public Class Form1Tests
              "(8, 'OT', 'A', 'd1', '101', '', 'x', 'prn8', 'x', 'x', 'x')," &
              "(9, 'OT', 'A', 'd1', '101', 'keep9', NULL, 'prn9', NULL, NULL, NULL)," &
              "(10, 'NET', 'A', 'd1', '101', 'net10', 'x', 'x', '', 'ip10', 'mac10')," &
-             "(11, 'NET', 'A', 'd1', '101', 'net11', NULL, NULL, 'keep11', 'ip11', 'mac11');")
+             "(11, 'NET', 'A', 'd1', '101', 'net11', NULL, NULL, 'keep11', 'ip11', 'mac11')," &
+             "(12, 'NET', 'A', 'd1', '101', 'net12', NULL, NULL, NULL, NULL, NULL);")
 
-        Convert(oldBase, newBase)
-
-        Assert.Equal("11", Rows(newBase, "SELECT COUNT(*) FROM kompy"))
+        Assert.Equal("Конвертирование завершено", Convert(oldBase, newBase))
+        Assert.Equal("12", Rows(newBase, "SELECT COUNT(*) FROM kompy"))
         Assert.Equal("1" & vbLf & "2", Rows(newBase, "SELECT id FROM SPR_CPU ORDER BY id"))
         Assert.Equal("7", Rows(newBase, "SELECT id FROM TBL_PPR"))
         Assert.Equal("1.7.3", Rows(newBase, "SELECT access FROM CONFIGURE"))
@@ -134,16 +134,16 @@ Public Class Form1Tests
         Assert.Equal("A|d1" & vbLf & "B|d2", Rows(newBase, "SELECT FILIAL, MESTO FROM SPR_OTD_FILIAL ORDER BY FILIAL"))
         Assert.Equal("A|d1|101" & vbLf & "A|d1|102", Rows(newBase, "SELECT FILIAL, MESTO, KABN FROM SPR_KAB ORDER BY KABN"))
         Assert.Equal(String.Join(vbLf, "6|mon6|mon6|x|NULL", "7|keep7|NULL|NULL|NULL", "8|prn8|prn8|x|NULL", "9|keep9|NULL|NULL|NULL",
-                                 "10|net10|NULL|ip10|mac10", "11|net11|NULL|keep11|NULL"),
+                                 "10|net10|NULL|ip10|mac10", "11|net11|NULL|keep11|NULL", "12|net12|NULL|NULL|NULL"),
                      Rows(newBase, "SELECT id, net_name, psevdonim, NET_IP_1, net_mac_1 FROM kompy WHERE id > 5 ORDER BY id"))
     End Sub
 
     <Fact>
-    Public Sub ConvertFromAnEmptyOrMissingOldBaseLeavesTheNewBaseEmptyAndStillEnds()
+    Public Sub ConvertFromAnEmptyOrMissingOldBaseLeavesTheNewBaseEmptyAndSaysSo()
         File.WriteAllBytes(Path.Combine(Dir, "empty.mdb"), New Byte() {})
         For Each oldBase As String In {Path.Combine(Dir, "empty.mdb"), Path.Combine(Dir, "missing.mdb")}
             Dim newBase As String = MakeBase("new" & Path.GetFileName(oldBase))
-            Convert(oldBase, newBase)
+            Assert.NotEqual("Конвертирование завершено", Convert(oldBase, newBase))
             Assert.Equal("0|0|0", Rows(newBase, "SELECT (SELECT COUNT(*) FROM CONFIGURE), (SELECT COUNT(*) FROM kompy), (SELECT COUNT(*) FROM SPR_FILIAL)"))
         Next
         Assert.False(File.Exists(Path.Combine(Dir, "missing.mdb")))
