@@ -62,8 +62,8 @@ Public Class Form1
         Dim qryst As String
         Dim qrystr As String
         ' Object, so a NULL source field is moved as NULL instead of leaving the previous row's value.
-        Dim pname As Object
         Dim ppr As Object
+        Dim pname As Object
         Dim gp As String
         Dim gpsql As String
         Dim gpr As String
@@ -713,7 +713,7 @@ Public Class Form1
             .MoveFirst()
             Do While Not .EOF()
                 If .Fields("net_name").Value = "" Then
-                    ppr = .Fields("monitor_name").Value
+                    pname = .Fields("monitor_name").Value
                     ' Each fix reopens the single row by id in its own recordset and updates it
                     ' there, while the outer recordset keeps its position. The id is concatenated
                     ' unquoted, so it must be numeric.
@@ -722,8 +722,8 @@ Public Class Form1
                     tmpRSup.Open(qrystr, DB7, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
 
                     With tmpRSup
-                        .Fields("net_name").Value = ppr
-                        .Fields("psevdonim").Value = ppr
+                        .Fields("net_name").Value = pname
+                        .Fields("psevdonim").Value = pname
                         .Update()
                     End With
                     tmpRSup.Close()
@@ -745,14 +745,14 @@ Public Class Form1
             .MoveFirst()
             Do While Not .EOF()
                 If .Fields("net_name").Value = "" Then
-                    ppr = .Fields("PRINTER_NAME_1").Value
+                    pname = .Fields("PRINTER_NAME_1").Value
                     qrystr = "select * from kompy where id=" & .Fields("id").Value
                     tmpRSup = New Recordset
                     tmpRSup.Open(qrystr, DB7, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
 
                     With tmpRSup
-                        .Fields("net_name").Value = ppr
-                        .Fields("psevdonim").Value = ppr
+                        .Fields("net_name").Value = pname
+                        .Fields("psevdonim").Value = pname
                         .Update()
                     End With
                     tmpRSup.Close()
@@ -774,15 +774,15 @@ Public Class Form1
             .MoveFirst()
             Do While Not .EOF()
                 If .Fields("NET_IP_1").Value = "" Then
-                    ppr = .Fields("PRINTER_NAME_2").Value
-                    pname = .Fields("PRINTER_PROIZV_2").Value
+                    pname = .Fields("PRINTER_NAME_2").Value
+                    ppr = .Fields("PRINTER_PROIZV_2").Value
                     qrystr = "select * from kompy where id=" & .Fields("id").Value
                     tmpRSup = New Recordset
                     tmpRSup.Open(qrystr, DB7, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
 
                     With tmpRSup
-                        .Fields("NET_IP_1").Value = ppr
-                        .Fields("net_mac_1").Value = pname
+                        .Fields("NET_IP_1").Value = pname
+                        .Fields("net_mac_1").Value = ppr
                         .Update()
                     End With
                     tmpRSup.Close()
