@@ -802,11 +802,5 @@ Public Class Form1
         Else
             MsgBox("Конвертирование завершено", MsgBoxStyle.Information)
         End If
-
-        Exit Sub
-        Me.Cursor = Cursors.Default
-        Exit Sub
-ErrHand:
-        MsgBox(Err.Description)
     End Sub
 End Class
